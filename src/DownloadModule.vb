@@ -162,6 +162,22 @@ Public Class DownloadModule
         End Set
     End Property
 
+    ''' <summary>
+    ''' Lets the user pick the folder for the current period on owner's UI thread, and keeps it in
+    ''' the LocalDir setting. Returns False when the dialog is cancelled.
+    ''' </summary>
+    Public Shared Function SelectLocalDir(owner As Control) As Boolean
+        Return owner.Invoke(
+            Function()
+                Using dialog As New FolderBrowserDialog With {.SelectedPath = LocalDir, .Description = "Välj mapp för tidtabellerna"}
+                    If dialog.ShowDialog(owner) <> DialogResult.OK Then Return False
+                    LocalDir = dialog.SelectedPath
+                End Using
+                My.Settings.LocalDir = String.Join(";", LocalDirs)
+                Return True
+            End Function)
+    End Function
+
     Public Shared ReadOnly Property UpdatedTimetables As IEnumerable(Of TimetableMetaData)
         Get
             Return Timetables.Where(Function(row) row.needsupdate)

@@ -48,9 +48,9 @@ Partial Class MainForm
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         Me.DataGridView.AutoGenerateColumns = False
-        Me.DataGridView.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.AllCells
         Me.DataGridView.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.DataGridView.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.RoutenumberDataGridViewTextBoxColumn, Me.DescriptionDataGridViewTextBoxColumn, Me.PeriodDataGridViewTextBoxColumn, Me.ChangedateDataGridViewTextBoxColumn})
+        Me.DataGridView.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.AllCells
         Me.DataGridView.DataSource = Me.TimetableMetaDataBindingSource
         Me.DataGridView.Location = New System.Drawing.Point(2, 75)
         Me.DataGridView.Name = "DataGridView"
