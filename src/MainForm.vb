@@ -20,6 +20,8 @@ Public Class MainForm
                                               Return True
                                           End Function)
 
+            ' The new list was written behind the BindingList's back, so the grid is told here.
+            If downloadNewList Then Timetables.ResetBindings()
             ' Skipped if the worker throws, but the Finally block below still runs.
             UpdateDataGridViewColors()
 
@@ -45,8 +47,10 @@ Public Class MainForm
                 Me.Text = Me.Text & " " & currentttp.period
             End If
 
-            ' Binding here fires DataBindingComplete, which applies the row colors.
+            ' Binding here fires DataBindingComplete on .NET, which applies the row colors; Mono
+            ' raises none for it, so they are applied here as well.
             TimetableMetaDataBindingSource.DataSource = Timetables
+            UpdateDataGridViewColors()
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
