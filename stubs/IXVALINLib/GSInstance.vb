@@ -30,6 +30,8 @@ Namespace Services
         End Sub
 
         Private Sub NewInstance()
+            ' gsapi_new_instance reads a non-null instance as one to share its context with.
+            instance = IntPtr.Zero
             Dim code = gsapi_new_instance(instance, IntPtr.Zero)
             If code < 0 Then Throw New ExternalException("Ghostscript kunde inte startas.", code)
         End Sub
