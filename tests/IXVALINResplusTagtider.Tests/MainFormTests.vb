@@ -55,7 +55,7 @@ Public Class MainFormTests
         ttperiods = Nothing
         currentttp = Nothing
         Using closer As New Timer With {.Interval = 100, .Enabled = True}
-            AddHandler closer.Tick, Sub() Application.OpenForms.OfType(Of MainForm).FirstOrDefault(Function(form) form.Text.EndsWith(Period1))?.Close()
+            AddHandler closer.Tick, Sub() Application.OpenForms.OfType(Of MainForm).FirstOrDefault(Function(form) form.Visible AndAlso form.Text.EndsWith(Period1))?.Close()
             Using New Answerer({CurrentPeriod, ChooseFolder(folder)})
                 GetType(MainForm).Assembly.EntryPoint.Invoke(Nothing, Nothing)
             End Using
