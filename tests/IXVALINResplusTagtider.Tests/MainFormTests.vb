@@ -28,12 +28,14 @@ Public Class MainFormTests
         WritePdf(Path.Combine(folder, "7.pdf"), 207)
         Using form = StartMainForm(folder, CurrentPeriod)
             Assert.Equal("", RedRoutes(form))
-            File.WriteAllText(ServerFile("list.txt"), "1|Stockholm C - Göteborg C|" & Period1 & "|1.pdf" & vbLf & "42|Kiruna C - Narvik|" & Period1 & "|42.pdf")
+            File.WriteAllText(ServerFile("list.txt"), String.Join(vbLf, "1|Stockholm C - Göteborg C|" & Period1 & "|1.pdf",
+                "42|Kiruna C - Narvik|" & Period1 & "|42.pdf", "99|Luleå C - Boden C|" & Period1 & "|99.pdf"))
             WritePdf(ServerFile("42.pdf"), 242)
+            WritePdf(ServerFile("99.pdf"), 299)
             File.SetLastWriteTime(ServerFile("1.pdf"), Date.Today.AddDays(1))
             ClickButton(form, "btnUpdateList")
-            Assert.Equal("1 42", Routes(form))
-            Assert.Equal("1 42", RedRoutes(form))
+            Assert.Equal("1 42 99", Routes(form))
+            Assert.Equal("1 42 99", RedRoutes(form))
         End Using
     End Sub
 
