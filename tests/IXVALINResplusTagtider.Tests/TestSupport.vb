@@ -10,7 +10,6 @@ Imports System.Reflection
 Public Module TestSupport
     Public ReadOnly WorkDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "tt-tests-" & Process.GetCurrentProcess.Id)
     Public ReadOnly DataDir As String = Path.Combine(WorkDir, "server")
-    Public ReadOnly Today As String = Date.Today.ToString("yyyy-MM-dd")
     Public ReadOnly Period1 As String = Date.Today.AddDays(-3).ToString("yyyy-MM-dd") & " - " & Date.Today.AddDays(180).ToString("yyyy-MM-dd")
     Public Port As Integer
     ''' <summary>The title and text of each dialog that the last answered action opened.</summary>
