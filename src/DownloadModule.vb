@@ -125,7 +125,8 @@ Public Class DownloadModule
 
     Public Shared ReadOnly Property AllLocalFiles As String()
         Get
-            Return Timetables.Select(Function(timetable) timetable.localpath).ToArray()
+            ' Timetables never downloaded, or removed after a failed download, are left out.
+            Return Timetables.Select(Function(timetable) timetable.localpath).Where(Function(localpath) File.Exists(localpath)).ToArray()
         End Get
     End Property
 
@@ -240,6 +241,7 @@ Public Class DownloadModule
                         Next
                         pForm.Controls.Add(panel)
                         Dim bFont As New Font("Tahoma", 10, FontStyle.Bold)
+                        AddHandler pForm.Disposed, Sub() bFont.Dispose()
                         Dim label = New Label With {.Text = "Det finns tidtabeller för innevarande och kommande tidtabellsperioder. Välj vilken period du vill hämta tidtabeller för:", .Font = bFont, .Dock = DockStyle.Fill}
                         panel.Controls.Add(label)
                         For Each ttp In ttperiods
@@ -385,9 +387,9 @@ Public Class DownloadModule
     Public Shared Function GetGSDLLPathFromRegistry() As String
         Try
             Using swkey = Registry.LocalMachine.OpenSubKey("SOFTWARE\GPL Ghostscript", False)
-                ' Ordering is by string, so "9.50" sorts after "10.00". A missing key throws and
-                ' the method returns Nothing.
-                Dim key1 = swkey.GetSubKeyNames.OrderBy(Function(n) n).Last
+                ' Ordering is by version number, so "10.00" sorts after "9.50". A missing key throws
+                ' and the method returns Nothing.
+                Dim key1 = swkey.GetSubKeyNames.OrderBy(Function(n) Val(n)).Last
                 Using key = swkey.OpenSubKey(key1)
                     Return key.GetValue("GS_DLL").ToString
                 End Using

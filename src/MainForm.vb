@@ -41,7 +41,7 @@ Public Class MainForm
         Try
             ' The list must load before the grid is bound, so a failed first download closes the
             ' form.
-            If Not RefreshList(True) Then Me.Dispose()
+            If Not RefreshList(True) Then Me.Dispose() : Exit Sub
 
             If currentttp IsNot Nothing Then
                 Me.Text = Me.Text & " " & currentttp.period
@@ -103,8 +103,8 @@ Public Class MainForm
                 DownloadRevisionHistory(ttmd)
             End If
 
-            Using frm = New Form With {.Size = Me.Size, .Text = "Ändringshistorik för tabell " & ttmd.routenumber}
-                Dim wb = New WebBrowser With {.Dock = DockStyle.Fill, .DocumentStream = File.OpenRead(ttmd.localhistorypath), .ScriptErrorsSuppressed = True}
+            Using frm = New Form With {.Size = Me.Size, .Text = "Ändringshistorik för tabell " & ttmd.routenumber}, historyStream = File.OpenRead(ttmd.localhistorypath)
+                Dim wb = New WebBrowser With {.Dock = DockStyle.Fill, .DocumentStream = historyStream, .ScriptErrorsSuppressed = True}
                 frm.Controls.Add(wb)
 
                 frm.ShowDialog(Me)

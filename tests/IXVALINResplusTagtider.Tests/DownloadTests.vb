@@ -85,8 +85,11 @@ Public Class DownloadTests
 
             ClickButton(form, "btnBuildCompletePDF", SaveAs(Path.Combine(folder, "a.pdf")), Click("Cancel"))
             Assert.False(File.Exists(Path.Combine(folder, "a.pdf")))
+            ' No merges the timetables that are there and leaves out the missing one.
+            WritePdf(Path.Combine(folder, "7.pdf"), 207)
             ClickButton(form, "btnBuildCompletePDF", SaveAs(Path.Combine(folder, "b.pdf")), Click("No"), Click("OK"))
-            Assert.Contains("Det gick inte att skapa PDF-filen: ", Seen(2))
+            Assert.DoesNotContain("Det gick inte att skapa PDF-filen: ", Seen(2))
+            Assert.Contains("0 0 207 400", File.ReadAllText(Path.Combine(folder, "b.pdf")))
             ClickButton(form, "btnBuildCompletePDF", SaveAs(Path.Combine(folder, "c.pdf")), Click("Yes"), Click("OK"))
             Assert.Equal("", RedRoutes(form))
             Dim merged = File.ReadAllText(Path.Combine(folder, "c.pdf"))
