@@ -11,10 +11,10 @@ Public Class MainForm
     Public Function RefreshList(downloadNewList As Boolean) As Boolean
         Try
             Dim res =
-                DoWorkWithProgressMessage(Me, "Vänta...",
-                                          Function(SetProgressMessage As AsyncMessageBox)
+                DoWorkWithProgressMessage(Me, waitMsg,
+                                          Function(AsyncMessageBox As AsyncMessageBox)
                                               If downloadNewList Then
-                                                  If Not DownloadTimetableList(SetProgressMessage) Then Return False
+                                                  If Not DownloadTimetableList(AsyncMessageBox) Then Return False
                                               End If
 
                                               Return True
@@ -69,9 +69,9 @@ Public Class MainForm
         ' including the history view.
         If Not File.Exists(ttmd.localpath) Then
             If MessageBox.Show(Me, "Tidtabellen har inte laddats ner. Vill du ladda ner den nu?", "Fil saknas", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then
-                DoWorkWithProgressMessage(Me, "Vänta...",
-                                          Function(SetProgressMessage As AsyncMessageBox)
-                                              DownloadModule.Refresh(SetProgressMessage, ttmd)
+                DoWorkWithProgressMessage(Me, waitMsg,
+                                          Function(AsyncMessageBox As AsyncMessageBox)
+                                              DownloadModule.Refresh(AsyncMessageBox, ttmd)
                                               Return True
                                           End Function)
                 RefreshList(False)
@@ -81,17 +81,17 @@ Public Class MainForm
         End If
 
         If ttmd.needsupdate AndAlso MessageBox.Show(Me, "Tidtabellen har ändrats sedan du laddade ner den senast. Vill du ladda ner den uppdaterade nu?", "Ändring", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then
-            DoWorkWithProgressMessage(Me, "Vänta...",
-                                      Function(SetProgressMessage As AsyncMessageBox)
-                                          DownloadModule.Refresh(SetProgressMessage, ttmd)
+            DoWorkWithProgressMessage(Me, waitMsg,
+                                      Function(AsyncMessageBox As AsyncMessageBox)
+                                          DownloadModule.Refresh(AsyncMessageBox, ttmd)
                                           Return True
                                       End Function)
             RefreshList(False)
         End If
 
-        ' Column 3 is the "Senast ändrad" column. Double-clicking it shows the change history, and
-        ' any other column opens the PDF.
-        If e.ColumnIndex = 3 Then
+        ' Double-clicking the "Senast ändrad" column shows the change history, and any other column
+        ' opens the PDF.
+        If e.ColumnIndex = ChangedateDataGridViewTextBoxColumn.Index Then
             ' A timetable without revision_history has nothing to download, so the history view
             ' stops here.
             If ttmd.revision_history Is Nothing Then
