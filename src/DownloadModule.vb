@@ -137,29 +137,29 @@ Public Class DownloadModule
     ''' </summary>
     Public Shared Property LocalDir As String
         Get
-            Dim tindex As Integer
+            Dim periodindex As Integer
             If _ttperiods Is Nothing OrElse _currentttp Is Nothing Then
-                tindex = _LocalDirs.Length - 1
+                periodindex = _LocalDirs.Length - 1
             Else
-                tindex = Array.IndexOf(_ttperiods, _currentttp)
+                periodindex = Array.IndexOf(_ttperiods, _currentttp)
             End If
             ' A period not found in ttperiods falls back to the first folder.
-            If tindex < 0 Then tindex = 0
-            If _LocalDirs Is Nothing OrElse _LocalDirs.Length <= tindex Then Return Nothing
-            Return _LocalDirs(tindex)
+            If periodindex < 0 Then periodindex = 0
+            If _LocalDirs Is Nothing OrElse _LocalDirs.Length <= periodindex Then Return Nothing
+            Return _LocalDirs(periodindex)
         End Get
         Set(value As String)
-            Dim tindex As Integer
+            Dim periodindex As Integer
             If _ttperiods Is Nothing OrElse _currentttp Is Nothing Then
-                tindex = _LocalDirs.Length - 1
+                periodindex = _LocalDirs.Length - 1
             Else
-                tindex = Array.IndexOf(_ttperiods, _currentttp)
+                periodindex = Array.IndexOf(_ttperiods, _currentttp)
             End If
-            If tindex < 0 Then tindex = 0
+            If periodindex < 0 Then periodindex = 0
             ' Growing the array keeps existing entries. Setting index 2 on a one-entry array
             ' leaves index 1 as Nothing.
-            If _LocalDirs Is Nothing OrElse _LocalDirs.Length <= tindex Then Array.Resize(LocalDirs, tindex + 1)
-            LocalDirs(tindex) = value
+            If _LocalDirs Is Nothing OrElse _LocalDirs.Length <= periodindex Then Array.Resize(LocalDirs, periodindex + 1)
+            LocalDirs(periodindex) = value
         End Set
     End Property
 
@@ -228,11 +228,7 @@ Public Class DownloadModule
             AsyncMessageBox.Invoke(
                 Sub()
                     ' With no control box, the button is the only way to close the dialog.
-                    Dim tmpform As New Form With {.StartPosition = FormStartPosition.CenterParent, .Text = "Välj tidtabellsperiod", .FormBorderStyle = FormBorderStyle.FixedToolWindow, .ControlBox = False}
-                    tmpform.Width = 400
-                    tmpform.Height = 250
-                    tmpform.ShowInTaskbar = True
-                    Using pForm = tmpform
+                    Using pForm As New Form With {.StartPosition = FormStartPosition.CenterParent, .Text = "Välj tidtabellsperiod", .FormBorderStyle = FormBorderStyle.FixedToolWindow, .ControlBox = False, .Width = 400, .Height = 250, .ShowInTaskbar = True}
                         ' The rows are one per period, plus the label and the button. Each row
                         ' gets an equal share.
                         Dim panel As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 1, .RowCount = ttperiods.Count + 2}
@@ -267,21 +263,20 @@ Public Class DownloadModule
 
         AsyncMessageBox.SetProgressMessage("Listan över tidtabeller bearbetas...")
 
-        Dim start2 = tableraw.IndexOf("<table class=""lineTimeTable""")
-        If start2 < 0 Then
+        Dim tablestart = tableraw.IndexOf("<table class=""lineTimeTable""")
+        If tablestart < 0 Then
             AsyncMessageBox.Invoke(Of String, String, MessageBoxButtons, MessageBoxIcon, DialogResult)(AddressOf MessageBox.Show, "Det går inte att hitta någon lista över tidtabeller.", "Fel", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End If
 
         Dim tbl As table
-        Dim strred As New StringReader(tableraw.Substring(start2))
+        Dim tablereader As New StringReader(tableraw.Substring(tablestart))
         Try
-            With System.Xml.XmlReader.Create(strred)
+            With System.Xml.XmlReader.Create(tablereader)
                 .Read()
                 ' The subtree stops at the table's end tag, so HTML after </table> is never
                 ' parsed.
-                Dim subx = .ReadSubtree
-                tbl = XmlDeserialize(Of table)(subx)
+                tbl = XmlDeserialize(Of table)(.ReadSubtree)
                 If tbl.tr Is Nothing Then Throw New Exception("Det går inte att hitta tidtabellslistan på sidan.")
             End With
         Catch ex As Exception
@@ -389,8 +384,8 @@ Public Class DownloadModule
             Using swkey = Registry.LocalMachine.OpenSubKey("SOFTWARE\GPL Ghostscript", False)
                 ' Ordering is by version number, so "10.00" sorts after "9.50". A missing key throws
                 ' and the method returns Nothing.
-                Dim key1 = swkey.GetSubKeyNames.OrderBy(Function(n) Val(n)).Last
-                Using key = swkey.OpenSubKey(key1)
+                Dim newestversion = swkey.GetSubKeyNames.OrderBy(Function(n) Val(n)).Last
+                Using key = swkey.OpenSubKey(newestversion)
                     Return key.GetValue("GS_DLL").ToString
                 End Using
             End Using
